@@ -1,0 +1,238 @@
+Imports System.Configuration
+
+
+''' <summary>
+''' Reads appSettings keys and returns the caller's default when a key is missing or its text will
+''' not convert. WriteManager does the writing.
+''' </summary>
+Public Class AppSettingsHelper
+
+#Region " - Get just the value of a simple AppSettings key"
+
+    Public Shared Function GetString(
+                  ByVal pKeyName As String,
+                  Optional ByVal pDefault As String = "") As String
+
+        ' A key that exists with an empty value is returned as it is. Only a missing key gives the
+        ' default.
+        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+
+        '...just return the default value if the key wasn't found AND NO OVERLOAD OF DEFAULT WAS SPECIFIED...just to keep things simple!
+        If retVal Is Nothing Then Return pDefault
+
+        Return retVal
+
+    End Function
+
+
+    ''' <summary>
+    ''' Returns Nothing when the key is missing or is not a whole number, so callers can tell that
+    ''' apart from any real value.
+    ''' </summary>
+    Public Shared Function GetInt32(
+                  ByVal pKeyName As String) As Int32?
+
+        Return GetInt32Impl(pKeyName, Nothing)
+
+    End Function
+
+
+    Public Shared Function GetInt32(
+                  ByVal pKeyName As String,
+                  ByVal pDefault As Int32) As Int32
+
+        Return GetInt32Impl(pKeyName, pDefault)
+
+    End Function
+
+
+    Private Shared Function GetInt32Impl(
+                             ByVal pKeyName As String,
+                             ByVal pDefault As Int32?) As Int32?
+
+        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+
+        '...just return the default value if the key wasn't found or is not Numeric...
+        If retVal Is Nothing OrElse
+           Not IsNumeric(retVal) Then Return pDefault
+
+        ' IsNumeric also passes values like "1.5" or "99999999999". Convert.ToInt32 throws on
+        ' those, and the default is returned.
+        Try
+            Return Convert.ToInt32(retVal)
+        Catch ex As Exception
+            Return pDefault
+        End Try
+
+    End Function
+
+
+    Public Shared Function GetDouble(
+                  ByVal pKeyName As String) As Double?
+
+        Return GetDoubleImpl(pKeyName, Nothing)
+
+    End Function
+
+
+    Public Shared Function GetDouble(
+                  ByVal pKeyName As String,
+                  ByVal pDefault As Double) As Double
+
+        Return GetDoubleImpl(pKeyName, pDefault)
+
+    End Function
+
+
+    Private Shared Function GetDoubleImpl(
+                             ByVal pKeyName As String,
+                             ByVal pDefault As Double?) As Double?
+
+        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+
+        '...just return the default value if the key wasn't found or is not Numeric...
+        If retVal Is Nothing OrElse
+           Not IsNumeric(retVal) Then Return pDefault
+
+        ' Conversion follows the current culture's number format.
+        Try
+            Return Convert.ToDouble(retVal)
+        Catch ex As Exception
+            Return pDefault
+        End Try
+
+    End Function
+
+
+    Public Shared Function GetBoolean(
+                  ByVal pKeyName As String) As Boolean?
+
+        Return GetBooleanImpl(pKeyName, Nothing)
+
+    End Function
+
+
+    Public Shared Function GetBoolean(
+                  ByVal pKeyName As String,
+                  ByVal pDefault As Boolean) As Boolean
+
+        Return GetBooleanImpl(pKeyName, pDefault)
+
+    End Function
+
+
+    Private Shared Function GetBooleanImpl(
+                             ByVal pKeyName As String,
+                             ByVal pDefault As Boolean?) As Boolean?
+
+        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+
+        '...just return the default value if the key wasn't found...
+        If retVal Is Nothing Then Return pDefault
+
+        ' Accepts yes/true/1/y/t and no/false/0/n/f in any case. Any other text gives the default.
+        retVal = retVal.ToLower()
+
+        '...for the record, I use StringComparer.OrdinalIgnoreCase for these string comparisons, which was new to me:
+        If {"yes", "true", "1", "y", "t"}.Contains(retVal, StringComparer.OrdinalIgnoreCase) Then Return True
+        If {"no", "false", "0", "n", "f"}.Contains(retVal, StringComparer.OrdinalIgnoreCase) Then Return False
+
+        '...avoiding an Exception just to depress me with a return statement:
+        Return pDefault
+
+    End Function
+
+    Public Shared Function GetEnum(Of TEnum As Structure)(
+                  ByVal pKeyName As String) As TEnum?
+
+        Return GetEnumImpl(Of TEnum)(pKeyName, Nothing)
+
+    End Function
+
+
+    Public Shared Function GetEnum(Of TEnum As Structure)(
+                  ByVal pKeyName As String,
+                  ByVal pDefault As TEnum) As TEnum
+
+        ' A non-null default is passed in, so .Value always has a value.
+        Return GetEnumImpl(Of TEnum)(pKeyName, pDefault).Value
+
+    End Function
+
+
+    Private Shared Function GetEnumImpl(Of TEnum As Structure)(
+                             ByVal pKeyName As String,
+                             ByVal pDefault As TEnum?) As TEnum?
+
+        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+
+        '...just return the default value if the key wasn't found...
+        If retVal Is Nothing Then Return pDefault
+
+        Try
+            Dim retEnum As TEnum
+            ' Case is ignored. A numeric string also parses, even when no member has that value.
+            retEnum = DirectCast(System.Enum.Parse(GetType(TEnum), retVal, True), TEnum)
+            Return retEnum
+        Catch ex As Exception
+            Return pDefault
+        End Try
+
+    End Function
+
+#End Region
+
+#Region " - Write"
+
+    ''' <summary>
+    ''' Edits the running executable's config file. Changes reach disk only when Save is called.
+    ''' </summary>
+    Public Class WriteManager
+
+        Private _myConfig As System.Configuration.Configuration
+
+        Sub New()
+
+            '...open up for edit:
+            _myConfig = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+
+        End Sub
+
+        Public Sub Save()
+
+            '...save changes back to file:
+            _myConfig.Save(ConfigurationSaveMode.Modified)
+
+            '...refresh section so new values take effect
+            ConfigurationManager.RefreshSection("appSettings")
+
+        End Sub
+
+        Public Sub SetValue(ByVal pKeyName As String,
+                            ByVal pValue As Object)
+
+            '...build value...
+            Dim configVal As String = Nothing
+
+            ' Nothing is stored as an empty value, which GetString then returns instead of its
+            ' default.
+            If pValue Is Nothing Then
+                configVal = ""
+            Else
+                configVal = pValue.ToString()
+            End If
+
+            '...assign value...
+            If _myConfig.AppSettings.Settings(pKeyName) IsNot Nothing Then
+                _myConfig.AppSettings.Settings(pKeyName).Value = configVal
+            Else
+                _myConfig.AppSettings.Settings.Add(pKeyName, configVal)
+            End If
+
+        End Sub
+
+    End Class
+
+#End Region
+
+End Class
