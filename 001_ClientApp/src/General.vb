@@ -15,15 +15,15 @@ Public Class General
         _settings = New MySettings(MySettings.eSource.File, "MySettings")
         _appEnvironment = Settings.GetEnum(Of eEnvironment)("App.Environment", eEnvironment.Production)
         _debugMode = Settings.GetBoolean("DebugMode", _appEnvironment = eEnvironment.Development)
-        _allowOpenCashDrawer = Settings.GetBoolean("DebugMode", True)
+        _allowOpenCashDrawer = Settings.GetBoolean("AllowOpenCashDrawer", True)
         _logPath = IO.Path.GetTempPath
         If _debugMode AndAlso _appEnvironment = eEnvironment.Development Then
             _logPath = Application.StartupPath
         End If
-        Dim logLevel As Logging.eLogLevel = Settings.GetEnum(Of Logging.eLogLevel)("Logging.LogFileLevel", Logging.eLogLevel.Informational)
-        Logging.MasterLoggingLevel = Logging.eLogLevel.TurnOffLogging
+        Dim logLevel As Logging.eLogLevel = Settings.GetEnum(Of Logging.eLogLevel)("Logging.LogFileLevel", Logging.eLogLevel.Info)
+        Logging.MasterLoggingLevel = Logging.eLogLevel.Off
         Logging.EnableFileLogSink(logLevel, IO.Path.Combine(General.LogPath, "ClientApp.log"))
-        Logging.FileCreationMode = Logging.eFileCreationMode.Append
+        Logging.FileCreationMode = Logging.eFileCreationMode.OneFile
         Logging.FileArchivePeriod = TimeSpan.FromDays(7)
         Logging.LogInformational("Starting up...")
         Logging.LogDebug($"Logging to '{Logging.GetLogFilePath}'.")

@@ -60,7 +60,7 @@ Public Class ReceiptPrinter
     End Sub
 
     Public Function GetRawText() As String
-        Dim s As String = System.Text.Encoding.ASCII.GetString(_buffer.GetBuffer)
+        Dim s As String = System.Text.Encoding.ASCII.GetString(_buffer.ToArray)
         Return s
     End Function
 

@@ -32,12 +32,12 @@ Public Class frmMain
             mnuOpenCashDrawer.Visible = False
         End If
 
-        ' Owner drawing is what makes DrawItem fire, so tabs can be painted in their session
-        ' colour.
-        BrowserTabs.DrawMode = TabDrawMode.OwnerDrawFixed
         ' Removes the designer's TabPage1, which has no BrowserPanel and would break
         ' GetBrowserPanel and DrawItem.
         BrowserTabs.TabPages.Clear()
+        ' Owner drawing is what makes DrawItem fire, so tabs can be painted in their session
+        ' colour.
+        BrowserTabs.DrawMode = TabDrawMode.OwnerDrawFixed
         DoAddTab()
 
         tmrLoading.Enabled = True
@@ -312,6 +312,7 @@ Public Class frmMain
         iPrinter.AddLine("1234567890123456789012345678901234567890xx")
         iPrinter.AddLine("")
         iPrinter.AddCutPaper()
+        RawPrinterHelper.SendStringToPrinter(iPrinterName, iPrinter.GetRawText())
     End Sub
 
     Private Sub mnuPrint_Click(sender As Object, e As EventArgs) Handles mnuPrint.Click

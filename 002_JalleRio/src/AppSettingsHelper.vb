@@ -32,7 +32,7 @@ Public Class AppSettingsHelper
     Public Shared Function GetInt32(
                   ByVal pKeyName As String) As Int32?
 
-        Return GetInt32Impl(pKeyName, Nothing)
+        Return GetInt32Impl(ConfigurationManager.AppSettings(pKeyName), Nothing)
 
     End Function
 
@@ -41,16 +41,16 @@ Public Class AppSettingsHelper
                   ByVal pKeyName As String,
                   ByVal pDefault As Int32) As Int32
 
-        Return GetInt32Impl(pKeyName, pDefault)
+        Return GetInt32Impl(ConfigurationManager.AppSettings(pKeyName), pDefault)
 
     End Function
 
 
-    Private Shared Function GetInt32Impl(
-                             ByVal pKeyName As String,
+    Friend Shared Function GetInt32Impl(
+                             ByVal pRawValue As String,
                              ByVal pDefault As Int32?) As Int32?
 
-        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+        Dim retVal As String = pRawValue
 
         '...just return the default value if the key wasn't found or is not Numeric...
         If retVal Is Nothing OrElse
@@ -70,7 +70,7 @@ Public Class AppSettingsHelper
     Public Shared Function GetDouble(
                   ByVal pKeyName As String) As Double?
 
-        Return GetDoubleImpl(pKeyName, Nothing)
+        Return GetDoubleImpl(ConfigurationManager.AppSettings(pKeyName), Nothing)
 
     End Function
 
@@ -79,16 +79,16 @@ Public Class AppSettingsHelper
                   ByVal pKeyName As String,
                   ByVal pDefault As Double) As Double
 
-        Return GetDoubleImpl(pKeyName, pDefault)
+        Return GetDoubleImpl(ConfigurationManager.AppSettings(pKeyName), pDefault)
 
     End Function
 
 
-    Private Shared Function GetDoubleImpl(
-                             ByVal pKeyName As String,
+    Friend Shared Function GetDoubleImpl(
+                             ByVal pRawValue As String,
                              ByVal pDefault As Double?) As Double?
 
-        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+        Dim retVal As String = pRawValue
 
         '...just return the default value if the key wasn't found or is not Numeric...
         If retVal Is Nothing OrElse
@@ -107,7 +107,7 @@ Public Class AppSettingsHelper
     Public Shared Function GetBoolean(
                   ByVal pKeyName As String) As Boolean?
 
-        Return GetBooleanImpl(pKeyName, Nothing)
+        Return GetBooleanImpl(ConfigurationManager.AppSettings(pKeyName), Nothing)
 
     End Function
 
@@ -116,16 +116,16 @@ Public Class AppSettingsHelper
                   ByVal pKeyName As String,
                   ByVal pDefault As Boolean) As Boolean
 
-        Return GetBooleanImpl(pKeyName, pDefault)
+        Return GetBooleanImpl(ConfigurationManager.AppSettings(pKeyName), pDefault)
 
     End Function
 
 
-    Private Shared Function GetBooleanImpl(
-                             ByVal pKeyName As String,
+    Friend Shared Function GetBooleanImpl(
+                             ByVal pRawValue As String,
                              ByVal pDefault As Boolean?) As Boolean?
 
-        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+        Dim retVal As String = pRawValue
 
         '...just return the default value if the key wasn't found...
         If retVal Is Nothing Then Return pDefault
@@ -145,7 +145,7 @@ Public Class AppSettingsHelper
     Public Shared Function GetEnum(Of TEnum As Structure)(
                   ByVal pKeyName As String) As TEnum?
 
-        Return GetEnumImpl(Of TEnum)(pKeyName, Nothing)
+        Return GetEnumImpl(Of TEnum)(ConfigurationManager.AppSettings(pKeyName), Nothing)
 
     End Function
 
@@ -155,16 +155,16 @@ Public Class AppSettingsHelper
                   ByVal pDefault As TEnum) As TEnum
 
         ' A non-null default is passed in, so .Value always has a value.
-        Return GetEnumImpl(Of TEnum)(pKeyName, pDefault).Value
+        Return GetEnumImpl(Of TEnum)(ConfigurationManager.AppSettings(pKeyName), pDefault).Value
 
     End Function
 
 
-    Private Shared Function GetEnumImpl(Of TEnum As Structure)(
-                             ByVal pKeyName As String,
+    Friend Shared Function GetEnumImpl(Of TEnum As Structure)(
+                             ByVal pRawValue As String,
                              ByVal pDefault As TEnum?) As TEnum?
 
-        Dim retVal As String = ConfigurationManager.AppSettings(pKeyName)
+        Dim retVal As String = pRawValue
 
         '...just return the default value if the key wasn't found...
         If retVal Is Nothing Then Return pDefault
@@ -189,13 +189,17 @@ Public Class AppSettingsHelper
     ''' </summary>
     Public Class WriteManager
 
-        Private _myConfig As System.Configuration.Configuration
+        Protected _myConfig As System.Configuration.Configuration
 
         Sub New()
 
             '...open up for edit:
             _myConfig = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
 
+        End Sub
+
+        Protected Sub New(ByVal pConfig As System.Configuration.Configuration)
+            _myConfig = pConfig
         End Sub
 
         Public Sub Save()

@@ -1,3 +1,15 @@
+' Development and Production name the same values as Dev and Prod, for callers that spell them out.
+Public Enum eEnvironment
+  NotSet
+  Dev
+  Test
+  Cert
+  Demo
+  Prod
+  Development = Dev
+  Production = Prod
+End Enum
+
 Public Class General
   Public Shared Function DetermineEnvironment() As JalleRio.eEnvironment
     ' A missing setting reads as "" and ends in NotSet.

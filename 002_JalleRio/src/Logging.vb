@@ -138,7 +138,7 @@ Public Class Logging
   ''' as the first step prior to logging an event.
   ''' </summary>
   ''' <remarks></remarks>
-  Public Shared GatherDataHelper As GatherDataDelegate
+  Public Shared GatherDataHelper As GatherDataDelegate = AddressOf DefaultGatherData
   Public Delegate Sub GatherDataDelegate(pEventData As EventData)
 
   ''' <summary>
@@ -146,7 +146,7 @@ Public Class Logging
   ''' format to be logged.
   ''' </summary>
   ''' <remarks></remarks>
-  Public Shared FormatEventHelper As EventDataFormatterDelegate
+  Public Shared FormatEventHelper As EventDataFormatterDelegate = AddressOf DefaultFormatter
   Public Delegate Function EventDataFormatterDelegate(pEventData As EventData) As String
 
   Public Delegate Sub EventDataTransmitterDelegate(pEventData As EventData)
@@ -446,7 +446,7 @@ Public Class Logging
 
   Protected Shared _enableFileSink As Boolean
   Protected Shared _enableEmailSink As Boolean
-  Protected Shared _emailTransmitter As EventDataTransmitterDelegate
+  Protected Shared _emailTransmitter As EventDataTransmitterDelegate = AddressOf SendEmail
 
   Public Shared Sub LogMessage(pMessage As String,
                         pSeverity As eSeverity,
@@ -794,7 +794,7 @@ Public Class Logging
   End Sub
 
 
-  Private Shared _emailDuplicateCheck As Dictionary(Of String, DateTime)
+  Private Shared _emailDuplicateCheck As New Dictionary(Of String, DateTime)
   Private Shared _lastEmailTime As DateTime
 
   ''' <summary>
