@@ -931,6 +931,8 @@ Public Class Logging
   End Function
 
   Protected Shared Sub CleanupFiles(pBaseFilename As String)
+    ' Without an archive period every file is kept.
+    If Not FileArchivePeriod.HasValue Then Exit Sub
     Dim basename = CreateFilenamesetPattern(pBaseFilename)
     ' The mask "app.*.log" matches only stamped files, never the plain "app.log" used in OneFile
     ' mode.

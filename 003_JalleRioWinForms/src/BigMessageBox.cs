@@ -12,11 +12,7 @@ namespace JalleRio.WinForms
 		{
 			using (var form = new Form { Text = pTitle, StartPosition = FormStartPosition.CenterScreen, ShowInTaskbar = false, Size = new Size(500, 350) })
 			{
-				form.TopMost = pOptions.TopMost;
-				if (pOptions.Width > 0)
-					form.Width = pOptions.Width;
-				if (pOptions.Height > 0)
-					form.Height = pOptions.Height;
+				pOptions.ApplyTo(form);
 
 				var close = new Button { Text = "Close", Dock = DockStyle.Bottom };
 				form.CancelButton = close;

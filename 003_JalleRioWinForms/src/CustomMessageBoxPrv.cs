@@ -19,11 +19,7 @@ namespace JalleRio.WinForms
 			MaximizeBox = false;
 			ShowInTaskbar = false;
 			Size = new Size(400, 180);
-			TopMost = pOptions.TopMost;
-			if (pOptions.Width > 0)
-				Width = pOptions.Width;
-			if (pOptions.Height > 0)
-				Height = pOptions.Height;
+			pOptions.ApplyTo(this);
 		}
 
 		/// <summary>

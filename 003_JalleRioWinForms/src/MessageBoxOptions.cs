@@ -8,5 +8,14 @@ namespace JalleRio.WinForms
 		public bool TopMost { get; set; }
 		public int Width { get; set; }
 		public int Height { get; set; }
+
+		internal void ApplyTo(System.Windows.Forms.Form pForm)
+		{
+			pForm.TopMost = TopMost;
+			if (Width > 0)
+				pForm.Width = Width;
+			if (Height > 0)
+				pForm.Height = Height;
+		}
 	}
 }
