@@ -39,7 +39,7 @@ Public Class IePrintSettings
     End Function
 
     Private Sub SetRegValue(pKey As String, pName As String, pValue As Object)
-        Registry.SetValue(pKey, pName, pValue, RegistryValueKind.String)
+        Registry.SetValue(pKey, pName, CStr(pValue), RegistryValueKind.String)
     End Sub
 
     Public Function Backup() As Boolean
