@@ -49,13 +49,15 @@ Friend Module Ui
     End Sub
 
     ''' <summary>
-    ''' Waits for an open T (titled pTitle, if given), then runs pUser on that form's own thread.
+    ''' Waits for an open T (titled pTitle, if given) whose Load has run (Mono's is_loaded: a form is
+    ''' Visible already while it loads), then runs pUser on that form's own thread.
     ''' </summary>
     Sub Answer(Of T As Form)(pTitle As String, pUser As Action(Of T))
         Dim lForm As T = Nothing
+        Dim lLoaded As FieldInfo = GetType(Form).GetField("is_loaded", BindingFlags.NonPublic Or BindingFlags.Instance)
         WaitFor(Function()
             Try
-                lForm = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.Visible AndAlso (pTitle Is Nothing OrElse f.Text = pTitle))
+                lForm = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.Visible AndAlso CBool(lLoaded.GetValue(f)) AndAlso (pTitle Is Nothing OrElse f.Text = pTitle))
             Catch ex As InvalidOperationException
             End Try
             Return lForm IsNot Nothing
