@@ -51,11 +51,8 @@ Public Class GeneralTests
         Dim lDefault As New ReceiptPrinter()
         lDefault.AddOpenDrawer()
         lDefault.AddCutPaper()
-        ' ESC p 0 @ 0xF0, then ESC i; ASCII turns 0xF0 into "?".
-        Dim lText As String = lDefault.GetRawText()
-        Assert.Equal(7, lText.Length)
-        Assert.Equal({27, 112, 0, 64}, lText.Take(4).Select(AddressOf AscW))
-        Assert.Equal({27, 105}, lText.Skip(5).Select(AddressOf AscW))
+        ' ESC p 0 @ 0xF0, then ESC i.
+        Assert.Equal({27, 112, 0, 64, 240, 27, 105}, lDefault.GetRawText().Select(AddressOf AscW))
 
         General.Settings.SetValue("Printer.Receipt.OpenDrawer", "27,112,1")
         General.Settings.SetValue("Printer.Receipt.CutPaper", "29,86,0")
@@ -99,6 +96,7 @@ Public Class GeneralTests
         Try
             Assert.Equal(pUrl, General.BaseUrl)
             Assert.Equal(pRestrict, General.RestrictUrl)
+            Assert.True(General.AllowOpenCashDrawer)
             Dim lLogPath As String = If(pInAppFolder, Application.StartupPath, Path.GetTempPath())
             Assert.Equal(lLogPath.TrimEnd("/"c), General.LogPath.TrimEnd("/"c))
             Assert.Equal(Path.Combine(lLogPath, If(pInAppFolder, "Temp", "ClientApp")), General.TempPath)

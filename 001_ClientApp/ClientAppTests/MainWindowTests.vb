@@ -105,6 +105,12 @@ Partial Public Class MainWindowTests
         Assert.NotSame(lFirst.CookieManager, lNew.CookieManager)
         Assert.Equal({1, -20}, TabsAndTop())
         _app.Shown(lNew.Browser, "Shop - Home")
+
+        ' Called from another thread, as here, a tab still joins the session it is given.
+        _frm.DoAddTab(Nothing, lNew.CookieManager)
+        Assert.Same(lNew.CookieManager, _app.Panel(1).CookieManager)
+        ClickTab(1, MouseButtons.Middle)
+        Assert.Equal({1, -20}, TabsAndTop())
     End Sub
 
     <Fact>

@@ -12,8 +12,7 @@ Partial Public Class MainWindowTests
     <Fact>
     Sub OpenCashDrawer_SendsDefaultDrawerCode()
         Dim lBytes As Byte() = Spooled("Receipt-*.prn", Sub() Done(_app.Click(_frm.mnuOpenCashDrawer)))
-        Assert.Equal(5, lBytes.Length)
-        Assert.Equal(New Byte() {27, 112, 0, 64}, lBytes.Take(4))
+        Assert.Equal(New Byte() {27, 112, 0, 64, 240}, lBytes)
     End Sub
 
     <Fact>

@@ -2,7 +2,7 @@ Imports JalleRio
 
 Public Class RawPrinterHelper
     <System.Runtime.InteropServices.DllImport("winspool.Drv", EntryPoint:="OpenPrinterW", SetLastError:=True, CharSet:=System.Runtime.InteropServices.CharSet.Unicode, ExactSpelling:=True, CallingConvention:=System.Runtime.InteropServices.CallingConvention.StdCall)> _
-    Public Shared Function OpenPrinter(ByVal src As String, ByRef hPrinter As IntPtr, ByVal pd As Long) As Boolean
+    Public Shared Function OpenPrinter(ByVal src As String, ByRef hPrinter As IntPtr, ByVal pd As IntPtr) As Boolean
     End Function
 
 
@@ -44,8 +44,11 @@ Public Class RawPrinterHelper
     Public Shared Function SendStringToPrinter(szPrinterName As String, szString As String) As Boolean
         Dim pBytes As IntPtr
         Dim dwCount As Int32
-        dwCount = szString.Length
-        pBytes = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(szString)
+        ' ISO-8859-1 turns each character back into the byte it came from (see ReceiptPrinter.GetRawText).
+        Dim bytes As Byte() = System.Text.Encoding.GetEncoding(28591).GetBytes(szString)
+        dwCount = bytes.Length
+        pBytes = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(dwCount)
+        System.Runtime.InteropServices.Marshal.Copy(bytes, 0, pBytes, dwCount)
         SendStringToPrinter = SendBytesToPrinter(szPrinterName, pBytes, dwCount)
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pBytes)
     End Function
@@ -79,7 +82,7 @@ Public Class RawPrinterHelper
 
         bSuccess = False
 
-        If OpenPrinter(szPrinterName, hPrinter, 0) Then
+        If OpenPrinter(szPrinterName, hPrinter, IntPtr.Zero) Then
             If StartDocPrinter(hPrinter, 1, di) Then
                 If StartPagePrinter(hPrinter) Then
                     bSuccess = WritePrinter(hPrinter, pBytes, dwCount, dwWritten)

@@ -60,7 +60,8 @@ Public Class ReceiptPrinter
     End Sub
 
     Public Function GetRawText() As String
-        Dim s As String = System.Text.Encoding.ASCII.GetString(_buffer.ToArray)
+        ' ISO-8859-1 keeps each byte as one character, so control codes above 127 survive.
+        Dim s As String = System.Text.Encoding.GetEncoding(28591).GetString(_buffer.ToArray)
         Return s
     End Function
 

@@ -65,7 +65,7 @@ Public Class frmMain
         If (Me.InvokeRequired) Then
             ' Browser controls must be created on the UI thread, so a call from another thread
             ' re-enters this method through Invoke.
-            Me.Invoke(Sub() DoAddTab(pUrl))
+            Me.Invoke(Sub() DoAddTab(pUrl, pCookieManager))
         Else
             Try
                 Dim iBrowser As New BrowserPanel(pUrl, RestrictUrl, TempPath, pCookieManager)
@@ -149,7 +149,9 @@ Public Class frmMain
 
         ' Entries are never removed, so a session keeps its colour after all of its tabs close.
         Dim iColor As Color = _cookieManagerToColor(iBrowser.CookieManager)
-        e.Graphics.FillRectangle(New SolidBrush(iColor), e.Bounds)
+        Using iBrush As New SolidBrush(iColor)
+            e.Graphics.FillRectangle(iBrush, e.Bounds)
+        End Using
         Dim iTextBounds As Rectangle = e.Bounds
         iTextBounds.Inflate(-2, -2)
         ' Shrinks the text area by 2 pixels on each side. For example, a 60x20 header gives 56x16.

@@ -45,7 +45,7 @@ static void to_utf8(const uint16_t *pText, char *pOut, size_t pSize)
 	pOut[n] = 0;
 }
 
-int OpenPrinterW(const uint16_t *pName, Printer **pPrinter, int64_t pDefault)
+int OpenPrinterW(const uint16_t *pName, Printer **pPrinter, void *pDefault)
 {
 	if (pName == NULL || pName[0] == 0) return 0;
 	Printer *printer = calloc(1, sizeof(Printer));
