@@ -12,13 +12,14 @@ Public Class ObjectTests
   <Fact>
   Sub GetArguments_ReadsKeysValuesAndFlags()
     Dim lArgs As Dictionary(Of String, String) = CommandLine.GetArguments(
-      {"--name=Bob", "-v", "/file", "'my file.txt'", "-name:Other", "stray", "-mode:""fast""", "-last"})
+      {"--name=Bob", "-v", "/file", "'my file.txt'", "-name:Other", "stray", "-mode:""fast""", "-at", "12:30", "-last"})
     Assert.Equal("Bob", lArgs("name"))
     Assert.Equal("true", lArgs("v"))
     Assert.Equal("my file.txt", lArgs("file"))
     Assert.Equal("fast", lArgs("mode"))
+    Assert.Equal("12:30", lArgs("at"))
     Assert.Equal("true", lArgs("last"))
-    Assert.Equal(5, lArgs.Count)
+    Assert.Equal(6, lArgs.Count)
   End Sub
 
   <Fact>
@@ -77,6 +78,14 @@ Public Class ObjectTests
     Dim lBack As DetailedResponse = CType(lSerializer.Deserialize(New StringReader(lXml.ToString())), DetailedResponse)
     Assert.Equal(eStatus.Warning, lBack.Status)
     Assert.Equal({"low paper"}, lBack.Messages)
+
+    ' As a member, it leaves the elements after it to its parent.
+    Dim lHolderSerializer As New XmlSerializer(GetType(ResponseHolder))
+    lXml = New StringWriter()
+    lHolderSerializer.Serialize(lXml, New ResponseHolder With {.Response = New DetailedResponse(eStatus.Error, "jam"), .Printer = "Receipt"})
+    Dim lHolder As ResponseHolder = CType(lHolderSerializer.Deserialize(New StringReader(lXml.ToString())), ResponseHolder)
+    Assert.Equal({"jam"}, lHolder.Response.Messages)
+    Assert.Equal("Receipt", lHolder.Printer)
   End Sub
 
   <Fact>
@@ -208,4 +217,9 @@ Public Class ObjectTests
     Assert.True(FileTypes.IsImage(FileTypes.eFileType.TifImage))
   End Sub
 
+End Class
+
+Public Class ResponseHolder
+  Public Property Response As DetailedResponse
+  Public Property Printer As String
 End Class

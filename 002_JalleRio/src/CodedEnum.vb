@@ -92,17 +92,21 @@ Public Class CodedEnum
 
 #Region " Private Methods "
 	Private Shared Function GetCodedValuesByName(pEnumType As Type) As Dictionary(Of String, CodedValues)
-		If Not _allCodedValuesByName.ContainsKey(pEnumType) Then LoadCodedValues(pEnumType)
+		SyncLock _allCodedValuesByName
+			If Not _allCodedValuesByName.ContainsKey(pEnumType) Then LoadCodedValues(pEnumType)
 
-		Return _allCodedValuesByName(pEnumType)
+			Return _allCodedValuesByName(pEnumType)
+		End SyncLock
 	End Function
 
 	Private Shared Function GetCodedValuesByCode(pEnumType As Type) As Dictionary(Of String, CodedValues)
 		' Both tables are filled by the same load, so the name table's presence is used as the
 		' test for either.
-		If Not _allCodedValuesByName.ContainsKey(pEnumType) Then LoadCodedValues(pEnumType)
+		SyncLock _allCodedValuesByName
+			If Not _allCodedValuesByName.ContainsKey(pEnumType) Then LoadCodedValues(pEnumType)
 
-		Return _allCodedValuesByCode(pEnumType)
+			Return _allCodedValuesByCode(pEnumType)
+		End SyncLock
 	End Function
 
 	Private Class CodedValues

@@ -14,10 +14,10 @@ Public Class CommandLine
 	Public Shared Function GetArguments(pArgsArray As String()) As Dictionary(Of String, String)
 		' Keys are case-sensitive, and the first occurrence of a key wins.
 		Dim lRtn As New Dictionary(Of String, String)
-		' Splits off a leading -, -- or / and then the first = or :, giving at most 3 parts:
-		' "--name=Bob" gives "", "name", "Bob"; "-v" gives "", "v"; a bare "Bob" stays one
-		' part.
-		Dim ssArgFmt As Regex = New Regex("^-{1,2}|^/|=|:", RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+		' Splits off a leading -, -- or / and then the first = or : after it, giving at most 3
+		' parts: "--name=Bob" gives "", "name", "Bob"; "-v" gives "", "v"; a bare "Bob" or
+		' "C:\file" stays one part.
+		Dim ssArgFmt As Regex = New Regex("^-{1,2}|^/|(?<=^(?:-{1,2}|/)[^=:]*)[=:]", RegexOptions.IgnoreCase Or RegexOptions.Compiled)
 		' Strips one optional quote at each end, independently.
 		Dim ssTrimQuotesFmt As Regex = New Regex("^['""]?(.*?)['""]?$", RegexOptions.IgnoreCase Or RegexOptions.Compiled)
 		Dim lPending As String = Nothing

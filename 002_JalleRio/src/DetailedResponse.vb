@@ -151,13 +151,16 @@ Public Class DetailedResponse
 	''' <summary>
 	''' Only StatusCode is read back; Status is ignored. The single Message that WriteXml writes
 	''' with its lines joined comes back as one NotSet message. A non-numeric StatusCode throws.
+	''' Reading stops past this element's end, so a parent's following elements stay for it.
 	''' </summary>
 	Public Sub ReadXml(reader As XmlReader) Implements IXmlSerializable.ReadXml
-		Do While reader.Read
+		Dim lDepth As Integer = reader.Depth
+		Do While reader.Read AndAlso reader.Depth > lDepth
 			If reader.NodeType <> XmlNodeType.Element Then Continue Do
 			If reader.Name = "StatusCode" Then _status = CType(CInt(reader.ReadInnerXml()), eStatusType)
 			If reader.Name = "Message" Then AddMessage(reader.ReadInnerXml())
 		Loop
+		If reader.NodeType = XmlNodeType.EndElement AndAlso reader.Depth = lDepth Then reader.Read()
 	End Sub
 
 	Public Sub WriteXml(writer As XmlWriter) Implements IXmlSerializable.WriteXml

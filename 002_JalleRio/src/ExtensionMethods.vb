@@ -135,7 +135,7 @@ Public Module ExtensionMethods
           Case eDupMergeStyle.OverwriteDups
             pDict1(lKey) = pDict2(lKey)
           Case eDupMergeStyle.ThrowError
-            If Not pDict1(lKey).Equals(pDict2(lKey)) Then
+            If Not Object.Equals(pDict1(lKey), pDict2(lKey)) Then
               Throw New Exception(String.Format("Dictionary Values for key {0} do not match {1} vs {2}", lKey, pDict1(lKey), pDict2(lKey)))
             End If
         End Select

@@ -762,18 +762,18 @@ Public Class Logging
       ' For example, "Error message from MyApp.Prod".
       Dim subject = String.Format("{0} message from {1}.{2}", pEventData.Severity.ToString(), AppName, AppEnvironment)
 
-      Dim server = New SmtpClient(smtp)
-      Dim msg = New MailMessage()
-      msg.From = New MailAddress(_emailFrom)
-      msg.Subject = subject
-      msg.Body = If(FormatEventHelper Is Nothing, pEventData.Message, FormatEventHelper.Invoke(pEventData))
+      Using server = New SmtpClient(smtp), msg = New MailMessage()
+        msg.From = New MailAddress(_emailFrom)
+        msg.Subject = subject
+        msg.Body = If(FormatEventHelper Is Nothing, pEventData.Message, FormatEventHelper.Invoke(pEventData))
 
-      ' Commas and semicolons both separate recipients.
-      For Each address In _emailTo.Replace(",", ";").Split(";"c)
-        msg.To.Add(address)
-      Next
+        ' Commas and semicolons both separate recipients.
+        For Each address In _emailTo.Replace(",", ";").Split(";"c)
+          msg.To.Add(address)
+        Next
 
-      server.Send(msg)
+        server.Send(msg)
+      End Using
 
     Catch ex As Exception
       ' This runs on the pool thread with no caller to report to, so the failure goes into the log
@@ -911,7 +911,7 @@ Public Class Logging
       If (String.IsNullOrEmpty(_currentLogFilepath)) Then
         If (FileCreationMode = eFileCreationMode.OneFilePerRun) Then
           Dim baseLogFilepath = CreateFilepathsetPattern(_logFile)
-          filePath = String.Format(baseLogFilepath, DateTime.Now.ToString("yyyyMMdd-hhmmss"))
+          filePath = String.Format(baseLogFilepath, DateTime.Now.ToString("yyyyMMdd-HHmmss"))
         Else
           filePath = _logFile
         End If
@@ -1185,32 +1185,38 @@ Public Class Logging
     End Property
 
     Public Shared Function GetAggregate(pName As String, Optional pGroupName As String = NO_GROUP_GROUP) As TimerAggregator
-      If _aggregateGroups.ContainsKey(pGroupName) Then
-        Dim groupInst = _aggregateGroups(pGroupName)
-        If groupInst.ContainsKey(pName) Then
-          ' MemberwiseClone is shallow, so the clone shares the live History queue.
-          Return groupInst(pName).Clone()
+      SyncLock _lockTarget
+        If _aggregateGroups.ContainsKey(pGroupName) Then
+          Dim groupInst = _aggregateGroups(pGroupName)
+          If groupInst.ContainsKey(pName) Then
+            ' MemberwiseClone is shallow, so the clone shares the live History queue.
+            Return groupInst(pName).Clone()
+          Else
+            Return Nothing
+          End If
         Else
           Return Nothing
         End If
-      Else
-        Return Nothing
-      End If
+      End SyncLock
     End Function
 
 
     Public Shared Function GetAggregates(Optional pGroupName As String = NO_GROUP_GROUP) As ICollection(Of TimerAggregator)
-      If _aggregateGroups.ContainsKey(pGroupName) Then
-        Dim groupInst = _aggregateGroups(pGroupName)
-        Return groupInst.Values.Select(Function(a) a.Clone()).ToList
-      Else
-        Return New List(Of TimerAggregator)()
-      End If
+      SyncLock _lockTarget
+        If _aggregateGroups.ContainsKey(pGroupName) Then
+          Dim groupInst = _aggregateGroups(pGroupName)
+          Return groupInst.Values.Select(Function(a) a.Clone()).ToList
+        Else
+          Return New List(Of TimerAggregator)()
+        End If
+      End SyncLock
     End Function
 
 
     Public Shared Function GetAllAggregates() As ICollection(Of TimerAggregator)
-      Return _aggregateGroups.Values.SelectMany(Function(grp) grp.Values, Function(grp, a) a.Clone()).ToList
+      SyncLock _lockTarget
+        Return _aggregateGroups.Values.SelectMany(Function(grp) grp.Values, Function(grp, a) a.Clone()).ToList
+      End SyncLock
     End Function
 
 

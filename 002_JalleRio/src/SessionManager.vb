@@ -32,8 +32,8 @@ Public MustInherit Class UserSessionData : Implements IUserSessionData
     Public Overridable Function Read(Of T)(ByVal pKey As String, ByVal pDefault As T) As T _
         Implements IUserSessionData.Read
 
+        Dim data As Object = Read(pKey)
         Try
-            Dim data As Object = Read(pKey)
             If data Is Nothing Then Return pDefault
             Return DirectCast(data, T)
         Catch e As Exception
@@ -172,11 +172,9 @@ Public Class MultiUserSessionData : Inherits UserSessionData
     End Function
 
     Public Overrides Function Read(ByVal pKey As String) As Object
-        If Not GetSession.ContainsKey(pKey) Then
-            Return Nothing
-        Else
-            Return GetSession()(pKey)
-        End If
+        Dim data As Object = Nothing
+        GetSession().TryGetValue(pKey, data)
+        Return data
     End Function
 
     Public Overrides Sub Write(ByVal pKey As String, ByVal pData As Object)
@@ -185,7 +183,9 @@ Public Class MultiUserSessionData : Inherits UserSessionData
 
     Private Function GetSession() As Dictionary(Of String, Object)
         ' Throws when the current session id was removed or never added.
-        Return _sessions(GetSessionId)
+        SyncLock (_lockTarget)
+            Return _sessions(GetSessionId)
+        End SyncLock
     End Function
 
     Private Function GetSessionId() As String
