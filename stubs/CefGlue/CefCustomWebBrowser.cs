@@ -155,8 +155,10 @@ namespace CefGlue
 		{
 			lock (_sync)
 			{
+				// The id moves first: the aborted load then sees that it is no longer the latest.
+				int lId = ++_loadId;
 				if (_request != null) _request.Abort();
-				return ++_loadId;
+				return lId;
 			}
 		}
 
