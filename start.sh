@@ -5,8 +5,8 @@
 set -e
 cd "$(dirname "$0")"
 source stubs/setup.sh
-dotnet build -c Release 001_ClientApp/src/ClientApp.vbproj
-out=001_ClientApp/src/bin/Release/net48
+dotnet build -c Release ClientApp/src/ClientApp.vbproj
+out=ClientApp/src/bin/Release/net48
 cp stubs/bin/SumatraPDF.exe "$out/"
 [ -f "$out/MySettings.config" ] || cat > "$out/MySettings.config" <<'XML'
 <?xml version="1.0" encoding="utf-8"?>
