@@ -123,7 +123,7 @@ Partial Public Class MainWindowTests
     <Fact>
     Sub TestPage_LoadsTestClient()
         Dim lBrowser = _app.Go(General.BaseUrl, "Shop - Home")
-        Done(_app.Click(_frm.TestPageToolStripMenuItem))
+        Done(_app.Click(_frm.mnuTestPage))
         _app.Shown(lBrowser, "Test Client")
     End Sub
 
@@ -169,7 +169,7 @@ Partial Public Class MainWindowTests
     Sub HelloToBrowser_RunsScripts()
         Dim lLog As String = Path.Combine(General.LogPath, "CefGlue.log")
         Dim lBefore As Integer = If(File.Exists(lLog), File.ReadAllText(lLog).Length, 0)
-        Done(_app.Click(_frm.HelloToolStripMenuItem))
+        Done(_app.Click(_frm.mnuHello))
         Dim lScripts As String = File.ReadAllText(lLog).Substring(lBefore)
         Assert.Contains("notify('ExecuteJavaScript works!');", lScripts)
         Assert.Contains("g_ClientApp_Endpoint.TestData({""id"":25,""name"":""the test""});", lScripts)
@@ -179,7 +179,7 @@ Partial Public Class MainWindowTests
     <Fact>
     Sub SendText_ShowsErrorPage()
         Dim lBrowser = _app.Go(General.BaseUrl, "Shop - Home")
-        Done(_app.Click(_frm.Test1ToolStripMenuItem))
+        Done(_app.Click(_frm.mnuSendText))
         _app.Shown(lBrowser, "Error")
         Assert.Contains("test error message", lBrowser.GetSource())
     End Sub

@@ -19,7 +19,7 @@ Partial Public Class MainWindowTests
     Sub TestPrinter_SendsLinesAndUserCutCode()
         General.Settings.SetValue("Printer.Receipt.CutPaper", "29,86,0")
         Try
-            Dim lBytes As Byte() = Spooled("Receipt-*.prn", Sub() Done(_app.Click(_frm.Test2ToolStripMenuItem)))
+            Dim lBytes As Byte() = Spooled("Receipt-*.prn", Sub() Done(_app.Click(_frm.mnuTestPrinter)))
             Dim lLines As String = String.Join(vbLf & vbCr, "Custom Lense                99.00", "Custom Frame               199.00",
                                                "Tinting                      8.50", "1234567890123456789012345678901234567890xx", "", "")
             Assert.Equal(Encoding.ASCII.GetBytes(lLines).Concat({29, 86, 0}), lBytes)

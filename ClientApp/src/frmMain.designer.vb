@@ -37,11 +37,11 @@ Partial Class frmMain
         Me.mnuViewLog = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuDevTools = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
-        Me.TestPageToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.HelloToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuTestPage = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuHello = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuPrint = New System.Windows.Forms.ToolStripMenuItem()
-        Me.Test1ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.Test2ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuSendText = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuTestPrinter = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuTabContext = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mnuDuplicateTab = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuRenameTab = New System.Windows.Forms.ToolStripMenuItem()
@@ -79,7 +79,7 @@ Partial Class frmMain
         'mnuMain
         '
         Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuHome, Me.mnuNewTab, Me.mnuOpenCashDrawer, Me.ToolStripSeparator2, Me.mnuSettings, Me.mnuAbout, Me.mnuTesting})
-        Me.mnuMain.Name = "ContextMenuStrip1"
+        Me.mnuMain.Name = "mnuMain"
         Me.mnuMain.Size = New System.Drawing.Size(166, 142)
         '
         'mnuHome
@@ -119,7 +119,7 @@ Partial Class frmMain
         '
         'mnuTesting
         '
-        Me.mnuTesting.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuViewLog, Me.mnuDevTools, Me.ToolStripSeparator1, Me.TestPageToolStripMenuItem, Me.HelloToolStripMenuItem, Me.mnuPrint, Me.Test1ToolStripMenuItem, Me.Test2ToolStripMenuItem})
+        Me.mnuTesting.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuViewLog, Me.mnuDevTools, Me.ToolStripSeparator1, Me.mnuTestPage, Me.mnuHello, Me.mnuPrint, Me.mnuSendText, Me.mnuTestPrinter})
         Me.mnuTesting.Name = "mnuTesting"
         Me.mnuTesting.Size = New System.Drawing.Size(165, 22)
         Me.mnuTesting.Text = "Testing"
@@ -141,17 +141,17 @@ Partial Class frmMain
         Me.ToolStripSeparator1.Name = "ToolStripSeparator1"
         Me.ToolStripSeparator1.Size = New System.Drawing.Size(149, 6)
         '
-        'TestPageToolStripMenuItem
+        'mnuTestPage
         '
-        Me.TestPageToolStripMenuItem.Name = "TestPageToolStripMenuItem"
-        Me.TestPageToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
-        Me.TestPageToolStripMenuItem.Text = "Test Page"
+        Me.mnuTestPage.Name = "mnuTestPage"
+        Me.mnuTestPage.Size = New System.Drawing.Size(152, 22)
+        Me.mnuTestPage.Text = "Test Page"
         '
-        'HelloToolStripMenuItem
+        'mnuHello
         '
-        Me.HelloToolStripMenuItem.Name = "HelloToolStripMenuItem"
-        Me.HelloToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
-        Me.HelloToolStripMenuItem.Text = "Hello to browser"
+        Me.mnuHello.Name = "mnuHello"
+        Me.mnuHello.Size = New System.Drawing.Size(152, 22)
+        Me.mnuHello.Text = "Hello to browser"
         '
         'mnuPrint
         '
@@ -159,17 +159,17 @@ Partial Class frmMain
         Me.mnuPrint.Size = New System.Drawing.Size(152, 22)
         Me.mnuPrint.Text = "Print"
         '
-        'Test1ToolStripMenuItem
+        'mnuSendText
         '
-        Me.Test1ToolStripMenuItem.Name = "Test1ToolStripMenuItem"
-        Me.Test1ToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
-        Me.Test1ToolStripMenuItem.Text = "Send text"
+        Me.mnuSendText.Name = "mnuSendText"
+        Me.mnuSendText.Size = New System.Drawing.Size(152, 22)
+        Me.mnuSendText.Text = "Send text"
         '
-        'Test2ToolStripMenuItem
+        'mnuTestPrinter
         '
-        Me.Test2ToolStripMenuItem.Name = "Test2ToolStripMenuItem"
-        Me.Test2ToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
-        Me.Test2ToolStripMenuItem.Text = "Test printer"
+        Me.mnuTestPrinter.Name = "mnuTestPrinter"
+        Me.mnuTestPrinter.Size = New System.Drawing.Size(152, 22)
+        Me.mnuTestPrinter.Text = "Test printer"
         '
         'mnuTabContext
         '
@@ -220,10 +220,10 @@ Partial Class frmMain
     Friend WithEvents mnuViewLog As ToolStripMenuItem
     Friend WithEvents mnuDevTools As ToolStripMenuItem
     Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
-    Friend WithEvents TestPageToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents HelloToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents Test1ToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents Test2ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents mnuTestPage As ToolStripMenuItem
+    Friend WithEvents mnuHello As ToolStripMenuItem
+    Friend WithEvents mnuSendText As ToolStripMenuItem
+    Friend WithEvents mnuTestPrinter As ToolStripMenuItem
     Friend WithEvents mnuTabContext As ContextMenuStrip
     Friend WithEvents mnuDuplicateTab As ToolStripMenuItem
     Friend WithEvents mnuRenameTab As ToolStripMenuItem

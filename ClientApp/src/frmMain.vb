@@ -11,7 +11,7 @@ Public Class frmMain
 
     Private _rightClickTab As TabPage = Nothing
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 #If Not DEBUG Then
         frmSplash.Show(Me)
 #End If
@@ -270,7 +270,7 @@ Public Class frmMain
         frmAbout.ShowDialog()
     End Sub
 
-    Private Sub OpenCashDrawerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles mnuOpenCashDrawer.Click
+    Private Sub mnuOpenCashDrawer_Click(sender As Object, e As EventArgs) Handles mnuOpenCashDrawer.Click
         Try
             ' The drawer is opened by sending raw printer text to the printer configured for
             ' receipts.
@@ -284,12 +284,12 @@ Public Class frmMain
         End Try
     End Sub
 
-    Private Sub TestPageToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TestPageToolStripMenuItem.Click
+    Private Sub mnuTestPage_Click(sender As Object, e As EventArgs) Handles mnuTestPage.Click
         Dim iBrowser As BrowserPanel = GetBrowserPanel()
         iBrowser.Browser.LoadUrl("http://localhost:8035/test/TestClient")
     End Sub
 
-    Private Sub HellooolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HelloToolStripMenuItem.Click
+    Private Sub mnuHello_Click(sender As Object, e As EventArgs) Handles mnuHello.Click
         Dim iBrowser As BrowserPanel = GetBrowserPanel()
         iBrowser.Browser.ExecuteJavaScript("notify('ExecuteJavaScript works!');")
         iBrowser.Browser.ExecuteJavaScriptFunction("g_ClientApp_Endpoint.ExchangeHello", "ClientApp")
@@ -300,12 +300,12 @@ Public Class frmMain
         iBrowser.Browser.ExecuteJavaScriptFunction("g_ClientApp_Endpoint.SetBackground", "red")
     End Sub
 
-    Private Sub Test1ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Test1ToolStripMenuItem.Click
+    Private Sub mnuSendText_Click(sender As Object, e As EventArgs) Handles mnuSendText.Click
         Dim iBrowser As BrowserPanel = GetBrowserPanel()
         iBrowser.DisplayErrorPage("test error message")
     End Sub
 
-    Private Sub Test2ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Test2ToolStripMenuItem.Click
+    Private Sub mnuTestPrinter_Click(sender As Object, e As EventArgs) Handles mnuTestPrinter.Click
         Dim iPrinterName As String = General.GetPrinter("Receipt")
         Dim iPrinter As New ReceiptPrinter()
         iPrinter.AddLine("Custom Lense                99.00")
