@@ -18,7 +18,7 @@ Public Class ReceiptPrinter
     End Sub
 
     Private Sub AddNewline()
-        AddBytes(New Byte() {CByte(&HA), CByte(&HD)})
+        AddBytes(New Byte() {&HA, &HD})
     End Sub
 
     Public Sub AddBytes(pBytes As Byte())
@@ -61,8 +61,7 @@ Public Class ReceiptPrinter
 
     Public Function GetRawText() As String
         ' ISO-8859-1 keeps each byte as one character, so control codes above 127 survive.
-        Dim s As String = System.Text.Encoding.GetEncoding(28591).GetString(_buffer.ToArray)
-        Return s
+        Return System.Text.Encoding.GetEncoding(28591).GetString(_buffer.ToArray)
     End Function
 
 

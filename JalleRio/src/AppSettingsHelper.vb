@@ -50,16 +50,14 @@ Public Class AppSettingsHelper
                              ByVal pRawValue As String,
                              ByVal pDefault As Int32?) As Int32?
 
-        Dim retVal As String = pRawValue
-
         '...just return the default value if the key wasn't found or is not Numeric...
-        If retVal Is Nothing OrElse
-           Not IsNumeric(retVal) Then Return pDefault
+        If pRawValue Is Nothing OrElse
+           Not IsNumeric(pRawValue) Then Return pDefault
 
         ' IsNumeric also passes values like "1.5" or "99999999999". Convert.ToInt32 throws on
         ' those, and the default is returned.
         Try
-            Return Convert.ToInt32(retVal)
+            Return Convert.ToInt32(pRawValue)
         Catch ex As Exception
             Return pDefault
         End Try
@@ -88,15 +86,13 @@ Public Class AppSettingsHelper
                              ByVal pRawValue As String,
                              ByVal pDefault As Double?) As Double?
 
-        Dim retVal As String = pRawValue
-
         '...just return the default value if the key wasn't found or is not Numeric...
-        If retVal Is Nothing OrElse
-           Not IsNumeric(retVal) Then Return pDefault
+        If pRawValue Is Nothing OrElse
+           Not IsNumeric(pRawValue) Then Return pDefault
 
         ' Conversion follows the current culture's number format.
         Try
-            Return Convert.ToDouble(retVal)
+            Return Convert.ToDouble(pRawValue)
         Catch ex As Exception
             Return pDefault
         End Try
@@ -125,17 +121,15 @@ Public Class AppSettingsHelper
                              ByVal pRawValue As String,
                              ByVal pDefault As Boolean?) As Boolean?
 
-        Dim retVal As String = pRawValue
-
         '...just return the default value if the key wasn't found...
-        If retVal Is Nothing Then Return pDefault
+        If pRawValue Is Nothing Then Return pDefault
 
         ' Accepts yes/true/1/y/t and no/false/0/n/f in any case. Any other text gives the default.
-        retVal = retVal.ToLower()
+        pRawValue = pRawValue.ToLower()
 
         '...for the record, I use StringComparer.OrdinalIgnoreCase for these string comparisons, which was new to me:
-        If {"yes", "true", "1", "y", "t"}.Contains(retVal, StringComparer.OrdinalIgnoreCase) Then Return True
-        If {"no", "false", "0", "n", "f"}.Contains(retVal, StringComparer.OrdinalIgnoreCase) Then Return False
+        If {"yes", "true", "1", "y", "t"}.Contains(pRawValue, StringComparer.OrdinalIgnoreCase) Then Return True
+        If {"no", "false", "0", "n", "f"}.Contains(pRawValue, StringComparer.OrdinalIgnoreCase) Then Return False
 
         '...avoiding an Exception just to depress me with a return statement:
         Return pDefault
@@ -164,16 +158,12 @@ Public Class AppSettingsHelper
                              ByVal pRawValue As String,
                              ByVal pDefault As TEnum?) As TEnum?
 
-        Dim retVal As String = pRawValue
-
         '...just return the default value if the key wasn't found...
-        If retVal Is Nothing Then Return pDefault
+        If pRawValue Is Nothing Then Return pDefault
 
         Try
-            Dim retEnum As TEnum
             ' Case is ignored. A numeric string also parses, even when no member has that value.
-            retEnum = DirectCast(System.Enum.Parse(GetType(TEnum), retVal, True), TEnum)
-            Return retEnum
+            Return DirectCast(System.Enum.Parse(GetType(TEnum), pRawValue, True), TEnum)
         Catch ex As Exception
             Return pDefault
         End Try

@@ -67,14 +67,14 @@ Public Class CodedEnum
 
 	' Get the list of all values and their corresponding description.
 	Public Shared Function GetValueDescriptionList(Of TEnum As Structure)(Optional pCategory As String = Nothing, Optional pIncludeHidden As Boolean = False) As IList(Of KeyValuePair(Of TEnum, String))
-		Dim lCodeDescriptionPairs As New List(Of KeyValuePair(Of TEnum, String))
+		Dim lValueDescriptionPairs As New List(Of KeyValuePair(Of TEnum, String))
 		Dim lCodedValues As IDictionary(Of String, CodedValues) = GetCodedValuesByName(GetType(TEnum))
 		For Each lCodedValue As CodedValues In lCodedValues.Values
 			If lCodedValue.Hidden AndAlso Not pIncludeHidden Then Continue For
 			If pCategory IsNot Nothing AndAlso Not lCodedValue.Categories.Contains(pCategory) Then Continue For
-			lCodeDescriptionPairs.Add(New KeyValuePair(Of TEnum, String)(DirectCast(CObj(lCodedValue.EnumValue), TEnum), lCodedValue.Description))
+			lValueDescriptionPairs.Add(New KeyValuePair(Of TEnum, String)(DirectCast(CObj(lCodedValue.EnumValue), TEnum), lCodedValue.Description))
 		Next
-		Return lCodeDescriptionPairs
+		Return lValueDescriptionPairs
 	End Function
 
 	' Get the list of all values and their corresponding description.

@@ -97,8 +97,7 @@ Public Module ExtensionMethods
       'Verify that the value to be returned is a String - in which case, an empty String should be returned
       'If it's something other than a String, then just return the default value for the current Type (which will likely be Nothing)
       If GetType(TValue) Is GetType(String) Then
-        Dim stringVal = String.Empty
-        Return CType(CObj(stringVal), TValue)
+        Return CType(CObj(String.Empty), TValue)
       Else
         Return Nothing
       End If

@@ -684,21 +684,16 @@ Public Class Logging
       End If
       If (stack IsNot Nothing) Then
         Dim frame = stack.GetFrame(0)
-        Dim sourceType = frame.GetMethod().ReflectedType.Name
-        Dim sourceMethod = frame.GetMethod().Name
-        Dim sourceLocation = String.Format("{0}:{1}", frame.GetFileName, frame.GetFileLineNumber())
-
-        pData.SourceObject = sourceType
-        pData.SourceMethod = sourceMethod
-        pData.SourceFileLocation = sourceLocation
+        pData.SourceObject = frame.GetMethod().ReflectedType.Name
+        pData.SourceMethod = frame.GetMethod().Name
+        pData.SourceFileLocation = String.Format("{0}:{1}", frame.GetFileName, frame.GetFileLineNumber())
       End If
     End If
 
     If (String.IsNullOrEmpty(pData.User)) Then
       Try
         'This MAY fail without a user context.
-        Dim user = Thread.CurrentPrincipal.Identity.Name
-        pData.User = user
+        pData.User = Thread.CurrentPrincipal.Identity.Name
       Catch
       End Try
     End If
